@@ -106,7 +106,7 @@ Public Class ZonalTopographyCommand
             End If
             ' Assigning to the property name sets the value the getter returns.
             Enabled = m_enabled
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pMxDoc)
+            ReleaseComObject(pMxDoc)
             pMxDoc = Nothing
             iLayers = 0
         End Get

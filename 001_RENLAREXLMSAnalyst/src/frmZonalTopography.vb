@@ -92,7 +92,7 @@ Public Class frmZonalTopography
             Call ValidateForm()
 
             'Garbage cleanup
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pMxDocument)
+            ReleaseComObject(pMxDocument)
             pMxDocument = Nothing
             pEnumLayer = Nothing
             pLayer = Nothing
@@ -295,7 +295,7 @@ Public Class frmZonalTopography
             mouseCursor.SetCursor(1)
 
             'garbage cleanup
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pMxDocument)
+            ReleaseComObject(pMxDocument)
             pMxDocument = Nothing
             pEnumLayer = Nothing
             pLayer = Nothing
@@ -381,7 +381,7 @@ Public Class frmZonalTopography
             Call ValidateForm()
 
             'garbage cleanup
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pMxDocument)
+            ReleaseComObject(pMxDocument)
             pMxDocument = Nothing
             pEnumLayer = Nothing
             pLayer = Nothing
@@ -675,8 +675,8 @@ Public Class frmZonalTopography
             End With
             pCalculator.Calculate()
             'populate fields with data from joined table
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCalculator)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            ReleaseComObject(pCalculator)
+            ReleaseComObject(pCursor)
             pCalculator = New Calculator
             pCursor = pDisplayTable.SearchDisplayTable(Nothing, False)
             With pCalculator
@@ -687,8 +687,8 @@ Public Class frmZonalTopography
             End With
             pCalculator.Calculate()
             'populate fields with data from joined table
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCalculator)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            ReleaseComObject(pCalculator)
+            ReleaseComObject(pCursor)
             pCalculator = New Calculator
             pCursor = pDisplayTable.SearchDisplayTable(Nothing, False)
             With pCalculator
@@ -698,13 +698,13 @@ Public Class frmZonalTopography
                 .Field = pDataset.Name & "." & "ELEV_MIN"
             End With
             pCalculator.Calculate()
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCalculator)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            ReleaseComObject(pCalculator)
+            ReleaseComObject(pCursor)
             'drop relate
             pDisplayRelClass.DisplayRelationshipClass(Nothing, esriJoinType.esriLeftInnerJoin)
 
             'gargage cleanup
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pMxDocument)
+            ReleaseComObject(pMxDocument)
             pMxDocument = Nothing
             pMap = Nothing
             pTable = Nothing
@@ -714,7 +714,7 @@ Public Class frmZonalTopography
             pGeoDataset2 = Nothing
             pZonalOp = Nothing
             pVariabTable = Nothing
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pTableWindow)
+            ReleaseComObject(pTableWindow)
             pTableWindow = Nothing
             pStandAloneTable = Nothing
             pDataset = Nothing
@@ -828,8 +828,8 @@ Public Class frmZonalTopography
             End With
             pCalculator.Calculate()
             'populate max field with data from joined table
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCalculator)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            ReleaseComObject(pCalculator)
+            ReleaseComObject(pCursor)
             pCalculator = New Calculator
             pCursor = pDisplayTable.SearchDisplayTable(Nothing, False)
             With pCalculator
@@ -840,8 +840,8 @@ Public Class frmZonalTopography
             End With
             pCalculator.Calculate()
             'populate min field with data from joined table
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCalculator)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            ReleaseComObject(pCalculator)
+            ReleaseComObject(pCursor)
             pCalculator = New Calculator
             pCursor = pDisplayTable.SearchDisplayTable(Nothing, False)
             With pCalculator
@@ -851,13 +851,13 @@ Public Class frmZonalTopography
                 .Field = pDataset.Name & "." & "SLP_P_MIN"
             End With
             pCalculator.Calculate()
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCalculator)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            ReleaseComObject(pCalculator)
+            ReleaseComObject(pCursor)
             'drop relate
             pDisplayRelClass.DisplayRelationshipClass(Nothing, esriJoinType.esriLeftOuterJoin)
 
             'garbage cleanup
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pMxDocument)
+            ReleaseComObject(pMxDocument)
             pMxDocument = Nothing
             pMap = Nothing
             pTable = Nothing
@@ -870,7 +870,7 @@ Public Class frmZonalTopography
             pSurfaceOp = Nothing
             pZonalOp = Nothing
             pVariabTable = Nothing
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pTableWindow)
+            ReleaseComObject(pTableWindow)
             pTableWindow = Nothing
             pStandAloneTable = Nothing
             pDataset = Nothing
@@ -982,8 +982,8 @@ Public Class frmZonalTopography
             End With
             pCalculator.Calculate()
             'populate max field with data from joined table
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCalculator)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            ReleaseComObject(pCalculator)
+            ReleaseComObject(pCursor)
             pCalculator = New Calculator
             pCursor = pDisplayTable.SearchDisplayTable(Nothing, False)
             With pCalculator
@@ -994,8 +994,8 @@ Public Class frmZonalTopography
             End With
             pCalculator.Calculate()
             'populate min field with data from joined table
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCalculator)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            ReleaseComObject(pCalculator)
+            ReleaseComObject(pCursor)
             pCalculator = New Calculator
             pCursor = pDisplayTable.SearchDisplayTable(Nothing, False)
             With pCalculator
@@ -1005,13 +1005,13 @@ Public Class frmZonalTopography
                 .Field = pDataset.Name & "." & "SLP_D_MIN"
             End With
             pCalculator.Calculate()
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCalculator)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            ReleaseComObject(pCalculator)
+            ReleaseComObject(pCursor)
             'drop relate
             pDisplayRelClass.DisplayRelationshipClass(Nothing, esriJoinType.esriLeftInnerJoin)
 
             'garbage cleanup
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pMxDocument)
+            ReleaseComObject(pMxDocument)
             pMxDocument = Nothing
             pMap = Nothing
             pTable = Nothing
@@ -1024,7 +1024,7 @@ Public Class frmZonalTopography
             pSurfaceOp = Nothing
             pZonalOp = Nothing
             pVariabTable = Nothing
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pTableWindow)
+            ReleaseComObject(pTableWindow)
             pTableWindow = Nothing
             pStandAloneTable = Nothing
             pDataset = Nothing
@@ -1177,8 +1177,8 @@ Public Class frmZonalTopography
             End With
             pCalculator.Calculate()
             'drop relate
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCalculator)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            ReleaseComObject(pCalculator)
+            ReleaseComObject(pCursor)
             ' The sine join is dropped before the cosine table is joined under the same
             ' relationship name. Both tables carry a MEAN column.
             pDisplayRelClass.DisplayRelationshipClass(Nothing, esriJoinType.esriLeftInnerJoin)
@@ -1200,8 +1200,8 @@ Public Class frmZonalTopography
                 .Field = pDataset.Name & "." & "COS_MEAN"
             End With
             pCalculator.Calculate()
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCalculator)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            ReleaseComObject(pCalculator)
+            ReleaseComObject(pCursor)
             'drop relate
             pDisplayRelClass.DisplayRelationshipClass(Nothing, esriJoinType.esriLeftInnerJoin)
             pDisplayRelClass = Nothing
@@ -1264,8 +1264,8 @@ Public Class frmZonalTopography
             pCalculator.Calculate()
 
             'drops the now useless fields
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCalculator)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+            ReleaseComObject(pCalculator)
+            ReleaseComObject(pCursor)
             ' SIN_MEAN and COS_MEAN only hold intermediate means. Once ASP_MEAN is written they
             ' are removed, so ASP_MEAN is the only aspect field left on the layer.
             If pTable.FindField("SIN_MEAN") <> -1 Then
@@ -1276,7 +1276,7 @@ Public Class frmZonalTopography
             End If
 
             'garbage cleanup
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pMxDocument)
+            ReleaseComObject(pMxDocument)
             pMxDocument = Nothing
             pMap = Nothing
             pTable = Nothing
@@ -1295,10 +1295,10 @@ Public Class frmZonalTopography
             pVaribTable = Nothing
             pCosine = Nothing
             pCosTable = Nothing
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pTableWindow)
+            ReleaseComObject(pTableWindow)
             pTableWindow = Nothing
             pStandAloneTable = Nothing
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(pCosTableWindow)
+            ReleaseComObject(pCosTableWindow)
             pCosTableWindow = Nothing
             pCosStandAloneTable = Nothing
             pDataset = Nothing

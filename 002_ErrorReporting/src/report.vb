@@ -142,7 +142,7 @@ Public Class report
 
     ReadOnly Property Host() As String
         Get
-            Return System.Net.Dns.GetHostByAddress("").HostName
+            Return System.Net.Dns.GetHostName()
         End Get
     End Property
 
