@@ -7,18 +7,19 @@ Imports System.Reflection
 ''' shown form to a handler, and message boxes are answered by their buttons.
 ''' </summary>
 Friend Module Modal
-    ''' <summary>Runs body; each form shown meanwhile goes once to handle. Returns those forms'
-    ''' captions, message boxes as their text.</summary>
+    ''' <summary>Runs body; each form shown meanwhile goes once to handle, from the form's own
+    ''' message queue so that the timer ticks on in any modal loop that handle opens. Returns those
+    ''' forms' captions, message boxes as their text.</summary>
     Friend Function WhileOpen(ByVal body As Action, ByVal handle As Action(Of Form)) As List(Of String)
         Dim seen As New List(Of Form)
         Dim texts As New List(Of String)
-        Using timer As New Timer With {.Interval = 50}
+        Using timer As New Timer With {.Interval = 20}
             AddHandler timer.Tick, Sub()
                                        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
                                            If f.Visible AndAlso Not seen.Contains(f) Then
                                                seen.Add(f)
                                                texts.Add(If(MessageText(f), f.Text))
-                                               handle(f)
+                                               f.BeginInvoke(New Action(Sub() handle(f)))
                                            End If
                                        Next
                                    End Sub
