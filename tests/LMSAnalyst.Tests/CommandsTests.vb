@@ -48,4 +48,14 @@ Public Class CommandsTests
         Assert.NotNull(about.pictureRENLAREXLogo.Image)
         Assert.False(about.Visible)
     End Sub
+
+    <Fact()> Public Sub ProgressFormOpensWithItsResourcesAndOKDisposesIt()
+        Dim progress As New frmProgressBar
+        progress.Show()
+        Assert.NotNull(progress.Icon)
+        progress.btnOK.Enabled = True
+        progress.btnOK.Visible = True
+        progress.btnOK.PerformClick()
+        Assert.True(progress.IsDisposed)
+    End Sub
 End Class
