@@ -46,11 +46,13 @@ Public Class ZonalTopographyTests
     Private Shared Function ShowZonalTopography(ByVal app As ArcMapApplication, ByVal drive As Action(Of frmZonalTopography), Optional ByVal reply As DialogResult = DialogResult.OK) As List(Of String)
         Dim form As New frmZonalTopography
         form.Application = app
-        form.PopulateControls()
-        Dim shown As List(Of String) = WhileOpen(Sub() form.ShowDialog(), Sub(f)
-                                                                              If f Is form Then drive(form)
-                                                                              If MessageText(f) IsNot Nothing Then Answer(f, reply)
-                                                                          End Sub)
+        Dim shown As List(Of String) = WhileOpen(Sub()
+                                                     form.PopulateControls()
+                                                     form.ShowDialog()
+                                                 End Sub, Sub(f)
+                                                              If f Is form Then drive(form)
+                                                              If MessageText(f) IsNot Nothing Then Answer(f, reply)
+                                                          End Sub)
         form.Dispose()
         Return shown
     End Function
@@ -210,10 +212,13 @@ Public Class ZonalTopographyTests
         Dim app As ArcMapApplication = NewApplication(New FeatureLayer("stands", stands), New RasterLayer("dem", Grid(300, 300, Function(x, y) 0.3 * x + 0.4 * y)))
         Dim form As New frmZonalTopography
         form.Application = app
-        form.PopulateControls()
-        WhileOpen(Sub() form.ShowDialog(), Sub(f)
+        WhileOpen(Sub()
+                      form.PopulateControls()
+                      form.ShowDialog()
+                  End Sub, Sub(f)
                                                If f Is form Then Run(Function(d) d.obBatch)(form)
                                                If f.Text = "Zonal Topography" AndAlso f IsNot form Then f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Cancel").PerformClick()
+                                               If MessageText(f) IsNot Nothing Then Answer(f, DialogResult.OK)
                                            End Sub)
         form.Dispose()
         AssertValues({50}, Column(stands, "SLP_P_MEAN"))
