@@ -194,15 +194,12 @@ Public Class ZonalTopographyTests
 
     <Fact()> Public Sub BatchWritesAllTenFields()
         Dim stands As FeatureClass = NewStands(1, Square(10, 10, 40, 40))
-        ShowZonalTopography(NewApplication(New FeatureLayer("stands", stands), New RasterLayer("dem", Plane())), Sub(form)
-                                                                                                                                        form.obBatch.PerformClick()
-                                                                                                                                        Run(Function(f) f.obBatch)(form)
-                                                                                                                                    End Sub)
+        ShowZonalTopography(NewApplication(New FeatureLayer("stands", stands), New RasterLayer("dem", Plane())), Run(Function(form) form.obBatch))
         ' Cells from x, y = 15 to 35: 0.3 x + 0.4 y runs from 10.5 to 24.5, 17.5 on average. The
         ' plane falls toward the south-west: sine -0.6, cosine -0.8.
-        AssertValues({50, 50, 50, Math.Atan(0.5) * 180 / Math.PI, 180 + Math.Atan(0.6 / 0.8) * 180 / Math.PI, 17.5, 24.5, 10.5}, _
-                     {"SLP_P_MEAN", "SLP_P_MAX", "SLP_P_MIN", "SLP_D_MEAN", "ASP_MEAN", "ELEV_MEAN", "ELEV_MAX", "ELEV_MIN"}.Select(Function(n) Column(stands, n)(0)).ToArray())
-        AssertValues({Math.Atan(0.5) * 180 / Math.PI, Math.Atan(0.5) * 180 / Math.PI}, {Column(stands, "SLP_D_MAX")(0), Column(stands, "SLP_D_MIN")(0)})
+        Dim degrees As Double = Math.Atan(0.5) * 180 / Math.PI
+        AssertValues({50, 50, 50, degrees, degrees, degrees, 180 + Math.Atan(0.6 / 0.8) * 180 / Math.PI, 17.5, 24.5, 10.5}, _
+                     {"SLP_P_MEAN", "SLP_P_MAX", "SLP_P_MIN", "SLP_D_MEAN", "SLP_D_MAX", "SLP_D_MIN", "ASP_MEAN", "ELEV_MEAN", "ELEV_MAX", "ELEV_MIN"}.Select(Function(n) Column(stands, n)(0)).ToArray())
     End Sub
 
     <Fact()> Public Sub CancelInTheProgressDialogSkipsTheRemainingAnalyses()
