@@ -101,8 +101,7 @@ Public Class MainWindow
     Private Function Create(ByVal progID As String) As Object
         If Not m_objects.ContainsKey(progID) Then
             Dim type As Type = Array.Find(m_plugin.GetTypes(), Function(t) t.FullName = progID OrElse _
-                (TypeOf Attribute.GetCustomAttribute(t, GetType(ProgIdAttribute)) Is ProgIdAttribute AndAlso _
-                 CType(Attribute.GetCustomAttribute(t, GetType(ProgIdAttribute)), ProgIdAttribute).Value = progID))
+                TryCast(Attribute.GetCustomAttribute(t, GetType(ProgIdAttribute)), ProgIdAttribute)?.Value = progID)
             If type Is Nothing Then Throw New TypeLoadException("No class of the plug-in has the ProgID " & progID & ".")
             Dim target As Object = Activator.CreateInstance(type)
             If TypeOf target Is ICommand Then CType(target, ICommand).OnCreate(m_app)
