@@ -35,14 +35,14 @@ Partial Public Class frmAbout
 
     Private Sub LinkRENLAREX_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles linkRENLAREX.LinkClicked
         ' The RENLAREX logo click opens this same site; change both together.
-        System.Diagnostics.Process.Start("http://www.forestlab.example")
+        WebSite.Open("http://www.forestlab.example")
     End Sub
 
     Private Sub pictureUWLogo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles pictureUWLogo.Click
-        System.Diagnostics.Process.Start("http://www.college.example")
+        WebSite.Open("http://www.college.example")
     End Sub
 
     Private Sub pictureRENLAREXLogo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles pictureRENLAREXLogo.Click
-        System.Diagnostics.Process.Start("http://www.forestlab.example")
+        WebSite.Open("http://www.forestlab.example")
     End Sub
 End Class
