@@ -59,7 +59,7 @@ Public Class report
             x = Value
             ' Assigning an exception is what triggers a report, and only while Enabled is True.
             ' The body built here is only shown locally; SendMail builds its own copy.
-            If bEnabled = True AndAlso Value.ToString.Length > 0 Then
+            If bEnabled = True AndAlso Not Value Is Nothing AndAlso Value.ToString.Length > 0 Then
                 Dim sBody As String = BuildEmailBody()
                 If Me.SendReport = True Then SendMail()
                 ' ServiceNotification puts the box on the active desktop even when the process has
