@@ -27,7 +27,8 @@ Public Class AboutCommand
         key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(sKey, True)
         'add a subkey with your main components category
         If Not (key Is Nothing) Then
-            key.CreateSubKey("{B56A7C42-83D4-11D2-A2E9-080009B6F22B}")
+            key.CreateSubKey("{B56A7C42-83D4-11D2-A2E9-080009B6F22B}").Close()
+            key.Close()
         End If
     End Sub
 
@@ -42,6 +43,7 @@ Public Class AboutCommand
             ' This must delete the same category GUID that RegisterFunction adds. DeleteSubKey
             ' throws if that subkey is already gone.
             key.DeleteSubKey("{B56A7C42-83D4-11D2-A2E9-080009B6F22B}")
+            key.Close()
         End If
     End Sub
 

@@ -102,9 +102,8 @@ Public Class LMSAnalystToolbar
         Dim sKey As String = "\Software\ESRI\ArcMap\Settings\PremierToolbars\"
         Dim removeKey As RegistryKey = Registry.CurrentUser.OpenSubKey(sKey, True)
         If Not (removeKey Is Nothing) Then
-            ' DeleteSubKey raises an exception when the subkey is absent, so unregistering after
-            ' the entry is gone fails at this call.
-            removeKey.DeleteSubKey("{" + t.GUID.ToString + "}")
+            ' An entry that is already gone is passed over.
+            removeKey.DeleteSubKey("{" + t.GUID.ToString + "}", False)
             removeKey.Close()
         End If
 

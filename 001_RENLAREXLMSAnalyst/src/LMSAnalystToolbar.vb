@@ -22,7 +22,8 @@ Public Class LMSAnalystToolbar
         If Not (key Is Nothing) Then
             ' This category GUID differs from the one the commands use. UnregisterFunction must
             ' delete the same value.
-            key.CreateSubKey("{B56A7C4A-83D4-11D2-A2E9-080009B6F22B}")
+            key.CreateSubKey("{B56A7C4A-83D4-11D2-A2E9-080009B6F22B}").Close()
+            key.Close()
         End If
 
         ' This key is under HKEY_CURRENT_USER, so only the account that runs the registration gets
@@ -30,7 +31,8 @@ Public Class LMSAnalystToolbar
         sKey = "\Software\ESRI\ArcMap\Settings\PremierToolbars"
         key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(sKey, True)
         If Not (key Is Nothing) Then
-            key.CreateSubKey("{" & t.GUID.ToString & "}")
+            key.CreateSubKey("{" & t.GUID.ToString & "}").Close()
+            key.Close()
         End If
     End Sub
 
@@ -43,14 +45,16 @@ Public Class LMSAnalystToolbar
         'delete your main components category subkey
         If Not (key Is Nothing) Then
             key.DeleteSubKey("{B56A7C4A-83D4-11D2-A2E9-080009B6F22B}")
+            key.Close()
         End If
 
-        ' DeleteSubKey throws if the toolbar's subkey is absent, for example when registration ran
-        ' under another account.
+        ' A toolbar subkey that is absent, for example when registration ran under another account,
+        ' is passed over.
         sKey = "\Software\ESRI\ArcMap\Settings\PremierToolbars\"
         key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(sKey, True)
         If Not (key Is Nothing) Then
-            key.DeleteSubKey("{" & t.GUID.ToString & "}")
+            key.DeleteSubKey("{" & t.GUID.ToString & "}", False)
+            key.Close()
         End If
     End Sub
 #End Region

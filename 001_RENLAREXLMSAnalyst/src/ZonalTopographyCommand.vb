@@ -26,7 +26,8 @@ Public Class ZonalTopographyCommand
         key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(sKey, True)
         'add a subkey with your main components category
         If Not (key Is Nothing) Then
-            key.CreateSubKey("{B56A7C42-83D4-11D2-A2E9-080009B6F22B}")
+            key.CreateSubKey("{B56A7C42-83D4-11D2-A2E9-080009B6F22B}").Close()
+            key.Close()
         End If
     End Sub
 
@@ -40,6 +41,7 @@ Public Class ZonalTopographyCommand
         'delete your main components category subkey
         If Not (key Is Nothing) Then
             key.DeleteSubKey("{B56A7C42-83D4-11D2-A2E9-080009B6F22B}")
+            key.Close()
         End If
     End Sub
 

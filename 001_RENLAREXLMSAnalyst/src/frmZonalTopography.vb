@@ -245,7 +245,7 @@ Public Class frmZonalTopography
             ElseIf obBatch.Checked = True Then 'batch calculation selected
                 ' Batch runs percent slope, degree slope, aspect and elevation in that order
                 ' against the same layer, field and raster.
-                pStepProgressor.MaxRange = 3
+                pStepProgressor.MaxRange = 4
                 pStepProgressor.Message = "Calculating Zonal Percent Slope..."
                 Call ZonalSlopePercent(pZoneFeatureLayer, pField, pRasterLayer, Verbose)
                 pStepProgressor.Step()
@@ -283,7 +283,8 @@ Public Class frmZonalTopography
             CurrentTime = DateAndTime.Timer
             Delay = CurrentTime + 3
             Do
-            Loop While DateAndTime.Timer < Delay
+                System.Threading.Thread.Sleep(100)
+            Loop While DateAndTime.Timer < Delay And DateAndTime.Timer >= CurrentTime
 
             'Release of the stepProgressor, progress dialog, and ESRI cancel tracker
             pStepProgressor.Hide()
@@ -1120,9 +1121,11 @@ Public Class frmZonalTopography
             ' two rasters let the zone mean be taken as a vector instead of a plain average of
             ' angles. For cells of 350 and 30 degrees the plain average is 190, while the mean
             ' sine 0.1632 and mean cosine 0.9254 give Atn(0.1763), about 10 degrees.
-            strAlebraExpress = "Sin([ASP] * " & dblPi / 180 & ")"
+            ' Flat cells hold -1, which is no direction, so they are set to NoData and left out of
+            ' the zone means. Str writes the factor with a point whatever the regional settings.
+            strAlebraExpress = "Sin(SetNull([ASP] < 0, [ASP]) * " & Str(dblPi / 180) & ")"
             pSineRaster = pMapAlgebraOp.Execute(strAlebraExpress)
-            strAlebraExpress = "Cos([ASP] * " & dblPi / 180 & ")"
+            strAlebraExpress = "Cos(SetNull([ASP] < 0, [ASP]) * " & Str(dblPi / 180) & ")"
             pCosineRaster = pMapAlgebraOp.Execute(strAlebraExpress)
 
             'create feature class descriptor for next step...must be polygon and use Item value as the zone field
@@ -1237,13 +1240,13 @@ Public Class frmZonalTopography
                 ' written. Any pair matching no branch gets 9998.
                 .PreExpression = "Dim dblAngle, PI as Double" & vbCrLf & _
                                  "PI = 4 * Atn(1)" & vbCrLf & _
-                                 "If Round([COS_MEAN], 4) = 1 And Round([SIN_MEAN], 4) = 0 Then 'N" & vbCrLf & _
+                                 "If Round([COS_MEAN], 4) > 0 And Round([SIN_MEAN], 4) = 0 Then 'N" & vbCrLf & _
                                  "   dblAngle = 0" & vbCrLf & _
-                                 "ElseIf Round([COS_MEAN], 4) = 0 And Round([SIN_MEAN], 4) = 1 Then 'E" & vbCrLf & _
+                                 "ElseIf Round([COS_MEAN], 4) = 0 And Round([SIN_MEAN], 4) > 0 Then 'E" & vbCrLf & _
                                  "   dblAngle = 90" & vbCrLf & _
-                                 "ElseIf Round([COS_MEAN], 4) = -1 And Round([SIN_MEAN], 4) = 0 Then 'S" & vbCrLf & _
+                                 "ElseIf Round([COS_MEAN], 4) < 0 And Round([SIN_MEAN], 4) = 0 Then 'S" & vbCrLf & _
                                  "   dblAngle = 180" & vbCrLf & _
-                                 "ElseIf Round([COS_MEAN], 4) = 0 And Round([SIN_MEAN], 4) = -1 Then 'W" & vbCrLf & _
+                                 "ElseIf Round([COS_MEAN], 4) = 0 And Round([SIN_MEAN], 4) < 0 Then 'W" & vbCrLf & _
                                  "   dblAngle = 270" & vbCrLf & _
                                  "ElseIf Round([COS_MEAN], 4) > 0 And Round([SIN_MEAN], 4) > 0 Then 'NE" & vbCrLf & _
                                  "   dblAngle = Atn(Round([SIN_MEAN], 4) / Round([COS_MEAN], 4)) * (180 / PI)" & vbCrLf & _

@@ -1,7 +1,7 @@
 ' Part of the ArcObjects stand-in: the Visual Basic Script subset that the field calculator and
 ' map algebra evaluate: numbers, [field] references, variables, + - * /, unary minus, parentheses,
-' = <> < > <= >=, And, Atn, Sin, Cos, Round(x, digits); Dim, assignment and If / ElseIf / Else /
-' End If; ' starts a comment.
+' = <> < > <= >=, And, Atn, Sin, Cos, Round(x, digits), SetNull(condition, x); Dim, assignment
+' and If / ElseIf / Else / End If; ' starts a comment.
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 
@@ -225,6 +225,11 @@ Namespace ESRI.ArcGIS.GeoDatabaseUI
                     Case "sin" : Return Function(s) Math.Sin(CDbl(args(0)(s)))
                     Case "cos" : Return Function(s) Math.Cos(CDbl(args(0)(s)))
                     Case "round" : Return Function(s) Math.Round(CDbl(args(0)(s)), If(args.Count > 1, CInt(args(1)(s)), 0))
+                    Case "setnull" ' map algebra: NoData where the condition holds
+                        Return Function(s)
+                                   If CBool(args(0)(s)) Then Throw New NullValue
+                                   Return args(1)(s)
+                               End Function
                 End Select
                 Throw New FormatException("Unknown function: " & token)
             End If

@@ -178,16 +178,27 @@ Public Class ZonalTopographyTests
     End Sub
 
     <Fact()> Public Sub AspectOfPlanesFacingEachQuadrant()
-        ' Six 5 x 5 blocks side by side, one empty column apart, facing NE, SE, SW, NW, E and W.
-        ' Stands 1-4 hold the middle 3 x 3 cells of the first four; stand 5 those of the E and W
-        ' blocks, whose mean sine and cosine are 0.
+        ' Ten 5 x 5 blocks side by side, one empty column apart, facing NE, SE, SW, NW, E, W, NE,
+        ' NW and E, the last one flat. Stands 1-4 hold the middle 3 x 3 cells of the first four;
+        ' stand 5 those of the E and W blocks, whose mean sine and cosine are 0; stand 6 those of
+        ' the second NE and NW blocks, with a mean sine of 0 and a cosine of 0.7071, which is north;
+        ' stand 7 those of the second E block and the flat one, whose flat cells have no direction.
+        ' The run takes a comma as decimal separator.
         Dim faces() As Func(Of Double, Double, Double) = {Function(x, y) -x - y, Function(x, y) -x + y, _
-            Function(x, y) x + y, Function(x, y) x - y, Function(x, y) -x, Function(x, y) x}
-        Dim dem As Raster = Grid(5, 35, Function(x, y) If(CInt(x - 5) \ 10 Mod 6 = 5, 0, faces(CInt(x - 5) \ 60)(x, y)))
+            Function(x, y) x + y, Function(x, y) x - y, Function(x, y) -x, Function(x, y) x, _
+            Function(x, y) -x - y, Function(x, y) x - y, Function(x, y) -x, Function(x, y) 0}
+        Dim dem As Raster = Grid(5, 59, Function(x, y) If(CInt(x - 5) \ 10 Mod 6 = 5, 0, faces(CInt(x - 5) \ 60)(x, y)))
         Dim stands As FeatureClass = NewStands(1, Square(10, 10, 40, 40), 2, Square(70, 10, 100, 40), 3, Square(130, 10, 160, 40), _
-                                            4, Square(190, 10, 220, 40), 5, Square(250, 10, 280, 40), 5, Square(310, 10, 340, 40))
-        ShowZonalTopography(NewApplication(New FeatureLayer("stands", stands), New RasterLayer("dem", dem)), Run(Function(form) form.obAspect))
-        AssertValues({45, 135, 225, 315, 9999, 9999}, Column(stands, "ASP_MEAN"))
+                                            4, Square(190, 10, 220, 40), 5, Square(250, 10, 280, 40), 5, Square(310, 10, 340, 40), _
+                                            6, Square(370, 10, 400, 40), 6, Square(430, 10, 460, 40), 7, Square(490, 10, 520, 40), 7, Square(550, 10, 580, 40))
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            ShowZonalTopography(NewApplication(New FeatureLayer("stands", stands), New RasterLayer("dem", dem)), Run(Function(form) form.obAspect))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        AssertValues({45, 135, 225, 315, 9999, 9999, 0, 0, 90, 90}, Column(stands, "ASP_MEAN"))
         Assert.Equal(-1, stands.FindField("SIN_MEAN"))
         Assert.Equal(-1, stands.FindField("COS_MEAN"))
     End Sub
