@@ -1051,7 +1051,7 @@ Public Class frmZonalTopography
             'decalaration of the variables used in the file
             Dim pAspectRaster As IRaster
             Dim pCalculator As ICalculator
-            Dim pCosine As IGeoDataset
+            Dim pCosineDataset As IGeoDataset
             Dim pCosineRaster As IRaster
             Dim pCosStandAloneTable As IStandaloneTable
             Dim pCosTableWindow As ITableWindow
@@ -1064,25 +1064,22 @@ Public Class frmZonalTopography
             Dim pFeatureClassDescriptor As IFeatureClassDescriptor
             Dim pFeatureClass As IFeatureClass
             Dim pGeoDataset As IGeoDataset
-            Dim dblPi As Double
             Dim pMap As IMap
             Dim pMapAlgebraOp As IMapAlgebraOp
-            Dim strAlebraExpress As String
+            Dim strAlgebraExpression As String
             Dim pNewRelClassFact As IMemoryRelationshipClassFactory
             Dim pMxDocument As IMxDocument
             Dim pRelClass As IRelationshipClass
-            Dim pSindeDataset As IGeoDataset
+            Dim pSineDataset As IGeoDataset
             Dim pSineRaster As IRaster
             Dim pStandAloneTable As IStandaloneTable
             Dim pTableWindow As ITableWindow
-            Dim pVaribTable As ITable
+            Dim pSineTable As ITable
             Dim pSurfaceOp As ISurfaceOp
             Dim pTable As ITable
             Dim pZonalOp As IZonalOp
             Dim strJoinTab As String
 
-            'pi value
-            dblPi = PI
             pMxDocument = CType(m_app.Document, IMxDocument)
             pMap = pMxDocument.FocusMap
             If Not CanEditWOEditSession(pFeatureLayer.FeatureClass) Then
@@ -1123,10 +1120,10 @@ Public Class frmZonalTopography
             ' sine 0.1632 and mean cosine 0.9254 give Atn(0.1763), about 10 degrees.
             ' Flat cells hold -1, which is no direction, so they are set to NoData and left out of
             ' the zone means. Str writes the factor with a point whatever the regional settings.
-            strAlebraExpress = "Sin(SetNull([ASP] < 0, [ASP]) * " & Str(dblPi / 180) & ")"
-            pSineRaster = pMapAlgebraOp.Execute(strAlebraExpress)
-            strAlebraExpress = "Cos(SetNull([ASP] < 0, [ASP]) * " & Str(dblPi / 180) & ")"
-            pCosineRaster = pMapAlgebraOp.Execute(strAlebraExpress)
+            strAlgebraExpression = "Sin(SetNull([ASP] < 0, [ASP]) * " & Str(PI / 180) & ")"
+            pSineRaster = pMapAlgebraOp.Execute(strAlgebraExpression)
+            strAlgebraExpression = "Cos(SetNull([ASP] < 0, [ASP]) * " & Str(PI / 180) & ")"
+            pCosineRaster = pMapAlgebraOp.Execute(strAlgebraExpression)
 
             'create feature class descriptor for next step...must be polygon and use Item value as the zone field
             pGeoDataset = pFeatureLayer.FeatureClass
@@ -1136,19 +1133,19 @@ Public Class frmZonalTopography
 
             'find sine value for zones
             pZonalOp = New RasterZonalOp
-            pSindeDataset = CType(pSineRaster, IGeoDataset)
-            pVaribTable = pZonalOp.ZonalStatisticsAsTable(pGeoDataset, pSindeDataset, True)
-            strJoinTab = pVaribTable.Fields.Field(1).Name
+            pSineDataset = CType(pSineRaster, IGeoDataset)
+            pSineTable = pZonalOp.ZonalStatisticsAsTable(pGeoDataset, pSineDataset, True)
+            strJoinTab = pSineTable.Fields.Field(1).Name
 
             'find cos value for zones
-            pCosine = CType(pCosineRaster, IGeoDataset)
-            pCosTable = pZonalOp.ZonalStatisticsAsTable(pGeoDataset, pCosine, True)
+            pCosineDataset = CType(pCosineRaster, IGeoDataset)
+            pCosTable = pZonalOp.ZonalStatisticsAsTable(pGeoDataset, pCosineDataset, True)
             pTableWindow = New TableWindow
-            pTableWindow.Table = pVaribTable
+            pTableWindow.Table = pSineTable
             pTableWindow.Application = m_app
 
             pStandAloneTable = New StandaloneTable
-            pStandAloneTable.Table = pVaribTable
+            pStandAloneTable.Table = pSineTable
 
             pCosTableWindow = New TableWindow
             pCosTableWindow.Table = pCosTable
@@ -1165,7 +1162,7 @@ Public Class frmZonalTopography
 
             'join sine data to feature layer
             pNewRelClassFact = New MemoryRelationshipClassFactory
-            pRelClass = pNewRelClassFact.Open("TabletoLayer", pVaribTable, strJoinTab, pTable, pField.Name, "forward", "backward", esriRelCardinality.esriRelCardinalityOneToOne)
+            pRelClass = pNewRelClassFact.Open("TabletoLayer", pSineTable, strJoinTab, pTable, pField.Name, "forward", "backward", esriRelCardinality.esriRelCardinalityOneToOne)
             pDisplayRelClass = CType(pFeatureLayer, IDisplayRelationshipClass)
             pDisplayRelClass.DisplayRelationshipClass(pRelClass, esriJoinType.esriLeftOuterJoin)
 
@@ -1288,15 +1285,15 @@ Public Class frmZonalTopography
             pAspectRaster = Nothing
             pMapAlgebraOp = Nothing
             pSineRaster = Nothing
-            strAlebraExpress = Nothing
+            strAlgebraExpression = Nothing
             pCosineRaster = Nothing
             strJoinTab = Nothing
             pFeatureClassDescriptor = Nothing
             pSurfaceOp = Nothing
             pZonalOp = Nothing
-            pSindeDataset = Nothing
-            pVaribTable = Nothing
-            pCosine = Nothing
+            pSineDataset = Nothing
+            pSineTable = Nothing
+            pCosineDataset = Nothing
             pCosTable = Nothing
             ReleaseComObject(pTableWindow)
             pTableWindow = Nothing
