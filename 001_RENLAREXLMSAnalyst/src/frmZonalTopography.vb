@@ -135,7 +135,6 @@ Public Class frmZonalTopography
             Dim CurrentTime As Double
             Dim Delay As Double
             Dim mouseCursor As IMouseCursor
-            Dim pAeLayer As IRasterLayer
             Dim pEnumLayer As IEnumLayer
             Dim pFeatureClass As IFeatureClass
             Dim pFeatureLayer As IFeatureLayer
@@ -174,7 +173,7 @@ Public Class frmZonalTopography
                             pFields = pFeatureClass.Fields
                             Dim value As Long
                             For value = 0 To pFields.FieldCount - 1
-                                If pFields.Field(value).Type < 5 Then
+                                If pFields.Field(value).Type < esriFieldType.esriFieldTypeDate Then
                                     If pFields.Field(value).Name = lbPolyID.Text Then
                                         pField = pFields.Field(value)
                                     End If
@@ -302,7 +301,6 @@ Public Class frmZonalTopography
             pLayer = Nothing
             pFeatureLayer = Nothing
             pFeatureClass = Nothing
-            pAeLayer = Nothing
             pRasterLayer = Nothing
             pZoneFeatureLayer = Nothing
             pField = Nothing
@@ -590,7 +588,7 @@ Public Class frmZonalTopography
             Dim pStandAloneTable As IStandaloneTable
             Dim pTable As ITable
             Dim pTableWindow As ITableWindow
-            Dim pVariabTable As ITable
+            Dim pZonalStatsTable As ITable
             Dim pZonalOp As IZonalOp
             Dim strJoinTab As String
 
@@ -635,19 +633,19 @@ Public Class frmZonalTopography
             pZonalOp = New RasterZonalOp
             ' The True argument skips NoData cells, so a polygon partly off the raster still gets
             ' statistics from the cells it does cover.
-            pVariabTable = pZonalOp.ZonalStatisticsAsTable(pGeoDataset, pGeoDataset2, True)
+            pZonalStatsTable = pZonalOp.ZonalStatisticsAsTable(pGeoDataset, pGeoDataset2, True)
             ' Field 1 of the statistics table is taken as the zone-value column, the one matched
             ' against the polygon ID field in the join.
-            strJoinTab = pVariabTable.Fields.Field(1).Name
+            strJoinTab = pZonalStatsTable.Fields.Field(1).Name
             pTableWindow = New TableWindow
-            pTableWindow.Table = pVariabTable
+            pTableWindow.Table = pZonalStatsTable
             pTableWindow.Application = m_app
 
 
             ' The standalone table is used only for its Name, which the calculator expressions
             ' need to reach the joined columns.
             pStandAloneTable = New StandaloneTable
-            pStandAloneTable.Table = pVariabTable
+            pStandAloneTable.Table = pZonalStatsTable
 
             pDataset = CType(pFeatureLayer.FeatureClass, IDataset)
             pDisplayTable = CType(pFeatureLayer, IDisplayTable)
@@ -657,7 +655,7 @@ Public Class frmZonalTopography
             ' Each zone's statistics row is joined to the polygons by ID. The left outer join
             ' keeps polygons that have no row, and their joined columns are null, which the
             ' nullable result fields can hold.
-            pRelClass = pNewRelClassFact.Open("TabletoLayer", pVariabTable, strJoinTab, pTable, pField.Name, "forward", "backward", esriRelCardinality.esriRelCardinalityOneToOne)
+            pRelClass = pNewRelClassFact.Open("TabletoLayer", pZonalStatsTable, strJoinTab, pTable, pField.Name, "forward", "backward", esriRelCardinality.esriRelCardinalityOneToOne)
             pDisplayRelClass = CType(pFeatureLayer, IDisplayRelationshipClass)
             pDisplayRelClass.DisplayRelationshipClass(pRelClass, esriJoinType.esriLeftOuterJoin)
             'populate fields with data from joined table
@@ -714,7 +712,7 @@ Public Class frmZonalTopography
             pFeatureClassDescriptor = Nothing
             pGeoDataset2 = Nothing
             pZonalOp = Nothing
-            pVariabTable = Nothing
+            pZonalStatsTable = Nothing
             ReleaseComObject(pTableWindow)
             pTableWindow = Nothing
             pStandAloneTable = Nothing
@@ -758,7 +756,7 @@ Public Class frmZonalTopography
             Dim pSurfaceOp As ISurfaceOp
             Dim pTable As ITable
             Dim pTableWindow As ITableWindow
-            Dim pVariabTable As ITable
+            Dim pZonalStatsTable As ITable
             Dim pZonalOp As IZonalOp
             Dim strJoinTab As String
 
@@ -800,22 +798,22 @@ Public Class frmZonalTopography
             pGeoDataset = CType(pFeatureClassDescriptor, IGeoDataset)
             pZonalOp = New RasterZonalOp
             ' Statistics are taken over the derived slope raster, not over the elevation values.
-            pVariabTable = pZonalOp.ZonalStatisticsAsTable(pGeoDataset, pGeoDataset2, True)
-            strJoinTab = pVariabTable.Fields.Field(1).Name
+            pZonalStatsTable = pZonalOp.ZonalStatisticsAsTable(pGeoDataset, pGeoDataset2, True)
+            strJoinTab = pZonalStatsTable.Fields.Field(1).Name
             pTableWindow = New TableWindow
-            pTableWindow.Table = pVariabTable
+            pTableWindow.Table = pZonalStatsTable
             pTableWindow.Application = m_app
 
 
             pStandAloneTable = New StandaloneTable
-            pStandAloneTable.Table = pVariabTable
+            pStandAloneTable.Table = pZonalStatsTable
 
             pDataset = CType(pFeatureLayer.FeatureClass, IDataset)
             pDisplayTable = CType(pFeatureLayer, IDisplayTable)
             pFeatureClass = pDisplayTable.DisplayTable
             'join to zonal stats to editable layer
             pNewRelClassFact = New MemoryRelationshipClassFactory
-            pRelClass = pNewRelClassFact.Open("TabletoLayer", pVariabTable, strJoinTab, pTable, pField.Name, "forward", "backward", esriRelCardinality.esriRelCardinalityOneToOne)
+            pRelClass = pNewRelClassFact.Open("TabletoLayer", pZonalStatsTable, strJoinTab, pTable, pField.Name, "forward", "backward", esriRelCardinality.esriRelCardinalityOneToOne)
             pDisplayRelClass = CType(pFeatureLayer, IDisplayRelationshipClass)
             pDisplayRelClass.DisplayRelationshipClass(pRelClass, esriJoinType.esriLeftOuterJoin)
             'populate mean field with data from joined table
@@ -870,7 +868,7 @@ Public Class frmZonalTopography
             pSlopeRaster = Nothing
             pSurfaceOp = Nothing
             pZonalOp = Nothing
-            pVariabTable = Nothing
+            pZonalStatsTable = Nothing
             ReleaseComObject(pTableWindow)
             pTableWindow = Nothing
             pStandAloneTable = Nothing
@@ -913,7 +911,7 @@ Public Class frmZonalTopography
             Dim pSurfaceOp As ISurfaceOp
             Dim pTable As ITable
             Dim pTableWindow As ITableWindow
-            Dim pVariabTable As ITable
+            Dim pZonalStatsTable As ITable
             Dim pZonalOp As IZonalOp
             Dim strJoinTab As String
 
@@ -954,22 +952,22 @@ Public Class frmZonalTopography
             pFeatureClassDescriptor.Create(pGeoDataset, Nothing, pField.Name)
             pGeoDataset = CType(pFeatureClassDescriptor, IGeoDataset)
             pZonalOp = New RasterZonalOp
-            pVariabTable = pZonalOp.ZonalStatisticsAsTable(pGeoDataset, pGeoDataset2, True)
-            strJoinTab = pVariabTable.Fields.Field(1).Name
+            pZonalStatsTable = pZonalOp.ZonalStatisticsAsTable(pGeoDataset, pGeoDataset2, True)
+            strJoinTab = pZonalStatsTable.Fields.Field(1).Name
             pTableWindow = New TableWindow
-            pTableWindow.Table = pVariabTable
+            pTableWindow.Table = pZonalStatsTable
             pTableWindow.Application = m_app
 
 
             pStandAloneTable = New StandaloneTable
-            pStandAloneTable.Table = pVariabTable
+            pStandAloneTable.Table = pZonalStatsTable
 
             pDataset = CType(pFeatureLayer.FeatureClass, IDataset)
             pDisplayTable = CType(pFeatureLayer, IDisplayTable)
             pFeatureClass = pDisplayTable.DisplayTable
             'join to zonal stats to editable layer
             pNewRelClassFact = New MemoryRelationshipClassFactory
-            pRelClass = pNewRelClassFact.Open("TabletoLayer", pVariabTable, strJoinTab, pTable, pField.Name, "forward", "backward", esriRelCardinality.esriRelCardinalityOneToOne)
+            pRelClass = pNewRelClassFact.Open("TabletoLayer", pZonalStatsTable, strJoinTab, pTable, pField.Name, "forward", "backward", esriRelCardinality.esriRelCardinalityOneToOne)
             pDisplayRelClass = CType(pFeatureLayer, IDisplayRelationshipClass)
             pDisplayRelClass.DisplayRelationshipClass(pRelClass, esriJoinType.esriLeftOuterJoin)
             'populate mean field with data from joined table
@@ -1024,7 +1022,7 @@ Public Class frmZonalTopography
             pSlopeRaster = Nothing
             pSurfaceOp = Nothing
             pZonalOp = Nothing
-            pVariabTable = Nothing
+            pZonalStatsTable = Nothing
             ReleaseComObject(pTableWindow)
             pTableWindow = Nothing
             pStandAloneTable = Nothing
@@ -1331,7 +1329,6 @@ Public Class frmZonalTopography
                 .Name = pName
                 .Type = esriFieldType.esriFieldTypeDouble
             End With
-            pField = CType(pFieldEdit, IField)
             MakeField = pField
 
             'garbage cleanup
