@@ -48,7 +48,7 @@ Public Class AboutCommand
     End Sub
 
 #End Region
-#Region ""
+#Region "COM GUIDs"
     Public Const ClassId As String = "451D8CA3-7AD3-40EC-9A86-E3C7E975CBBB"
     Public Const InterfaceId As String = "9C266009-EEED-4932-9259-67AC500C3329"
     Public Const EventsId As String = "EBD88C1F-DE72-49BB-9A8F-D6344D3E89AD"

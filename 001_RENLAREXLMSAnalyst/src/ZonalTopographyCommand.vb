@@ -153,8 +153,8 @@ Public Class ZonalTopographyCommand
             Exit Sub
         End If
         ' Show the Zonal Topography form here
-        Dim pZonaTopoForm As New frmZonalTopography
-        With pZonaTopoForm
+        Dim pZonalTopoForm As New frmZonalTopography
+        With pZonalTopoForm
             ' The application is handed to the form before PopulateControls runs. Keep that order.
             .Application = m_app
             .PopulateControls()
@@ -162,7 +162,7 @@ Public Class ZonalTopographyCommand
             ' A form shown with ShowDialog is not disposed when it closes, so it is disposed here.
             .Dispose()
         End With
-        pZonaTopoForm = Nothing
+        pZonalTopoForm = Nothing
 
         editor = Nothing
         uid = Nothing
